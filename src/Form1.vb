@@ -1,0 +1,17 @@
+Public Class Form1
+
+	Public Sub New()
+		InitializeComponent()
+	End Sub
+
+	''' <summary>
+	''' Button1 is hidden; this path never writes Result.
+	''' </summary>
+	Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+
+		Dim result As Integer = MainMod.GetFileName()
+		result = MainMod.RenameZipFile()
+
+	End Sub
+
+End Class
