@@ -8,8 +8,8 @@ Public Class JobTests
 
     Private ReadOnly m_Dir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName
 
-    ' Writes File1..File3 as the calling application does, runs Project.exe with the switch,
-    ' presses Return on its message boxes until it ends, and returns the Result it wrote.
+    ' Writes File1..File3 as the caller does, runs Project.exe with the switch, presses Return on
+    ' its message boxes until it ends, and returns the Result it wrote.
     Private Function Run(ByVal switch As String, ByVal file1 As String, Optional ByVal file2 As String = "", Optional ByVal file3 As String = "") As Integer
         Dim key As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\Structure\Common")
         key.SetValue("File1", file1)
@@ -64,8 +64,8 @@ Public Class JobTests
     Public Sub ExtractWritesEntryToFile3OrArchiveFolder()
         Dim zipPath As String = Box("a.txt", "b.txt")
         Assert.Equal(1, Run("-E", zipPath, "a.txt", Path.Combine(m_Dir, "out.txt")))
-        Assert.Equal("a.txt", File.ReadAllText(Path.Combine(m_Dir, "out.txt")))
         Assert.Equal(1, Run("-E", zipPath, "b.txt"))
+        Assert.Equal("a.txt", File.ReadAllText(Path.Combine(m_Dir, "out.txt")))
         Assert.Equal("b.txt", File.ReadAllText(Path.Combine(m_Dir, "b.txt")))
     End Sub
 
@@ -112,9 +112,10 @@ Public Class JobTests
     Public Sub FailedJobWritesResult0AndChangesNothing(ByVal switch As String, ByVal file1 As String, ByVal file2 As String, ByVal file3 As String)
         Box("a.txt")
         Make("notzip.zip")
-        Dim before As String() = Directory.GetFiles(m_Dir).Select(Function(f) f & Convert.ToBase64String(File.ReadAllBytes(f))).ToArray()
+        Dim files = Function() Directory.GetFiles(m_Dir).Select(Function(f) f & Convert.ToBase64String(File.ReadAllBytes(f))).ToArray()
+        Dim before As String() = files()
         Assert.Equal(0, Run(switch, If(file1 = "", "", Path.Combine(m_Dir, file1)), file2, file3))
-        Assert.Equal(before, Directory.GetFiles(m_Dir).Select(Function(f) f & Convert.ToBase64String(File.ReadAllBytes(f))).ToArray())
+        Assert.Equal(before, files())
     End Sub
 
 End Class
