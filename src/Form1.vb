@@ -9,8 +9,8 @@ Public Class Form1
 	''' </summary>
 	Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
 
-		Dim result As Integer = MainMod.GetFileName()
-		result = MainMod.RenameZipFile()
+		MainMod.GetFileName()
+		MainMod.RenameZipFile()
 
 	End Sub
 
